@@ -62,7 +62,7 @@ Friend Class SimpleShapeFile
             Return kRows
         End Get
     End Property
-    Public ReadOnly Property TypeAttr(ByVal iField As Integer) As ShapeLib.DBFFieldType
+    Default Public ReadOnly Property TypeAttr(ByVal iField As Integer) As ShapeLib.DBFFieldType
         Get
             Return Fields(iField).FieldType
         End Get

@@ -373,28 +373,28 @@ Public Class Form1
             myFileResult = myProcess.Process(i)
             Select Case myFileResult
 
-                Case PacketProcess.FileProsessStatus.NoTrans
+                Case PacketProcess.FileProsessStatus.NotNeeed
                     FileScip += 1
                     myReport.Add(New ReportMsg(myProcess(i) & " - не нуждается в трансформации", Color.DarkGray))
 
-                Case PacketProcess.FileProsessStatus.Err
+                Case PacketProcess.FileProsessStatus.ErrProcess
                     FileErr += 1
                     myReport.Add(New ReportMsg(myProcess(i) & ":" & myProcess.ErrTxt, Color.Red))
 
-                Case PacketProcess.FileProsessStatus.NoImp
+                Case PacketProcess.FileProsessStatus.None
                     FileNoImp += 1
                     myReport.Add(New ReportMsg(myProcess(i) & " - не изменен", Color.DarkGray))
 
-                Case PacketProcess.FileProsessStatus.NoDef
+                Case PacketProcess.FileProsessStatus.OnlySetDefaultCoord
                     myReport.Add(New ReportMsg(myProcess(i) & " - присвоена новая система координат", Color.Brown))
                     FileNoDef += 1
 
-                Case PacketProcess.FileProsessStatus.OnlyTrans
+                Case PacketProcess.FileProsessStatus.OnlyTransform
                     myReport.Add(New ReportMsg(myProcess(i) & " - трансформирован ", Color.Blue))
                     FileOnlyTrans += 1
 
                 ' Counted in both totals, so FileNoDef + FileOnlyTrans can exceed nFiles.
-                Case PacketProcess.FileProsessStatus.DefAndTrans
+                Case PacketProcess.FileProsessStatus.SetDefaultCoordAndTransform
                     myReport.Add(New ReportMsg(myProcess(i) & " - новая система коорд. + трансформация", Color.Green))
                     FileNoDef += 1
                     FileOnlyTrans += 1

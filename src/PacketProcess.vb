@@ -11,7 +11,7 @@ Friend Class PacketProcess
     ''' <summary>
     ''' Index into the list built by the constructor, from 0 to nFiles - 1.
     ''' </summary>
-    Public ReadOnly Property iFile(ByVal i) As String
+    Default Public ReadOnly Property iFile(ByVal i) As String
         Get
             Return SourcePathList(i)
         End Get
@@ -68,7 +68,7 @@ Friend Class PacketProcess
         Dim FlagSetDefaultCoord = False
         If Not IO.File.Exists(sourcePRJ) Then
             Select Case TransType
-                Case Form1.TransTypeCode.NoSet, Form1.TransTypeCode.OnlyDefault
+                Case Form1.TransTypeCode.TransAndDefault, Form1.TransTypeCode.OnlyDefault
                     'формируем все проекции как по умолчанию
                     'проверка Файла данных попадает ли в один из путей без проекции
                     Dim InNotCoordFolder = False
@@ -90,8 +90,8 @@ Friend Class PacketProcess
                     ' and does not write its own.
                     ProcessShape.createPRJ(sourcePRJ, default_SourcePRJ)
                     FlagSetDefaultCoord = True
-                ' In NoTransform mode, files without a PRJ are skipped entirely.
-                Case Form1.TransTypeCode.NoTransform
+                ' In OnlyTrans mode, files without a PRJ are skipped entirely.
+                Case Form1.TransTypeCode.OnlyTrans
                     'пропускаем обработку
                     Process = FileProsessStatus.None
                     Exit Function

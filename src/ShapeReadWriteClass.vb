@@ -113,7 +113,7 @@ Friend Class ShapeReadWriteClass
 
         '--определим тип трансформации, (и собственный тип, если без проекций)
         Dim MyPrjName As GSK2011Trasform.GEOGCS
-        ' A GSK-2011 datum needs no conversion. Geographic SK-42, PZ-90 and WGS-84 go through the
+        ' A GSK-2011 datum needs no conversion. Geographic SK-42, SK-95 and WGS-84 go through the
         ' built-in converter. Any other datum, or any projected system, goes through Proj4.
         ' MyPrjName is set only on the built-in branch, the only one that reads it.
         If src_datumType = GeoWKTNameSpace.DATUM.splDatumType.GSK_2011 Then
@@ -121,8 +121,8 @@ Friend Class ShapeReadWriteClass
         Else
             If src_wktType = GeoWKT.PRJType.NotProjected Then
                 Select Case src_datumType
-                    Case GeoWKTNameSpace.DATUM.splDatumType.KRASOVSK_42 : TransType = TRANS_TYPE.MyTransform : MyPrjName = GSK2011Trasform.GEOGCS.SK_42
-                    Case GeoWKTNameSpace.DATUM.splDatumType.PZ_90 : TransType = TRANS_TYPE.MyTransform : MyPrjName = GSK2011Trasform.GEOGCS.SK_95
+                    Case GeoWKTNameSpace.DATUM.splDatumType.SK_42 : TransType = TRANS_TYPE.MyTransform : MyPrjName = GSK2011Trasform.GEOGCS.SK_42
+                    Case GeoWKTNameSpace.DATUM.splDatumType.SK_95 : TransType = TRANS_TYPE.MyTransform : MyPrjName = GSK2011Trasform.GEOGCS.SK_95
                     Case GeoWKTNameSpace.DATUM.splDatumType.WGS_84 : TransType = TRANS_TYPE.MyTransform : MyPrjName = GSK2011Trasform.GEOGCS.WGS_84
                     Case Else : TransType = TRANS_TYPE.Proj4Transform
                 End Select

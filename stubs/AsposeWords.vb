@@ -117,7 +117,6 @@ Namespace Aspose.Words
     End Class
 
     Public Class Run
-        Inherits Node
         Public Font As New Font
         Public Text As String = ""
         Friend PageBreak As Boolean
@@ -141,7 +140,6 @@ Namespace Aspose.Words
     End Class
 
     Public Class Body
-        Inherits Node
         Public ReadOnly ChildNodes As New NodeCollection
     End Class
 
@@ -176,7 +174,6 @@ Namespace Aspose.Words
     End Class
 
     Public Class Document
-        Inherits Node
         Public ReadOnly ChildNodes As New NodeCollection
 
         ''' <summary>

@@ -205,8 +205,7 @@ Namespace MapTools
         End Function
 
         Private Shared Function ToNative(ByVal text As String) As Byte()
-            Dim bytes As Byte() = System.Text.Encoding.Default.GetBytes(If(text, "") & ChrW(0))
-            Return bytes
+            Return System.Text.Encoding.Default.GetBytes(If(text, "") & ChrW(0))
         End Function
 
     End Class

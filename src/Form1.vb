@@ -629,12 +629,12 @@ Public Class Form1
 
         NotCoordFolders = New List(Of NotCoordFolderClass)
 
-        Dim FileReader As System.IO.TextReader
-        FileReader = New System.IO.StreamReader(NotCoordDefPath, System.Text.Encoding.GetEncoding("windows-1251"))
+        Dim FileReader As System.IO.TextReader = Nothing
 
         Dim simpleWord As String
 
         Try
+            FileReader = New System.IO.StreamReader(NotCoordDefPath, System.Text.Encoding.GetEncoding("windows-1251"))
             simpleWord = FileReader.ReadLine
 
             Do Until simpleWord Is Nothing
@@ -652,7 +652,7 @@ Public Class Form1
 
 
         Catch ex As Exception
-            FileReader.Close()
+            If FileReader IsNot Nothing Then FileReader.Close()
             NotCoordFolders = Nothing
             Return False
         End Try

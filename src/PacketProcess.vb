@@ -64,7 +64,7 @@ Friend Class PacketProcess
         ErrTxt = ""
         Dim sourcePath = SourcePathList(iFile)
         Dim sourcePathWithoutExtension = ProcessShape.FilePath2FilePathWithoutExtension(sourcePath)
-        Dim sourcePRJ = IO.Path.ChangeExtension(sourcePathWithoutExtension, "prj")
+        Dim sourcePRJ = sourcePathWithoutExtension & ".prj"
         Dim FlagSetDefaultCoord = False
         If Not IO.File.Exists(sourcePRJ) Then
             Select Case TransType
@@ -88,7 +88,11 @@ Friend Class PacketProcess
 
                     ' The default PRJ now sits next to the source, so wrt.Process below finds it
                     ' and does not write its own.
-                    ProcessShape.createPRJ(sourcePRJ, default_SourcePRJ)
+                    If Not ProcessShape.createPRJ(sourcePRJ, default_SourcePRJ) Then
+                        ErrTxt = "не удалось записать файл PRJ"
+                        Process = FileProsessStatus.ErrProcess
+                        Exit Function
+                    End If
                     FlagSetDefaultCoord = True
                 ' In OnlyTrans mode, files without a PRJ are skipped entirely.
                 Case Form1.TransTypeCode.OnlyTrans

@@ -17,7 +17,7 @@ Class ProcessShape
             ErrTxt = "не удалось очистить папку для формирования временных файлов"
             Return False
         End If
-        Dim sourcePRJ = IO.Path.ChangeExtension(tmpPathWithoutExtension, "prj")
+        Dim sourcePRJ = tmpPathWithoutExtension & ".prj"
         If Not IO.File.Exists(sourcePRJ) Then
             If default_SourcePRJ <> "" Then
                 If Not createPRJ(sourcePRJ, default_SourcePRJ) Then
@@ -61,15 +61,15 @@ Class ProcessShape
         Next
         SHP_read_write.Close()
         GC.Collect()
-        Dim resShp = IO.Path.ChangeExtension(tmpPath_withoutExtension, "prj")
+        Dim resShp = tmpPath_withoutExtension & ".prj"
         ' The result PRJ holds the target projection text, not the source one.
         If Not createPRJ(resShp, TargetPRJ) Then
             ErrTxt = "не удалось записать в TMP результирующий файл PRJ"
             Return False
         End If
         'copy dbf file if exists
-        Dim SRCdbf = IO.Path.ChangeExtension(tmpPathWithoutExtension, "dbf")
-        Dim resDBF = IO.Path.ChangeExtension(tmpPath_withoutExtension, "dbf")
+        Dim SRCdbf = tmpPathWithoutExtension & ".dbf"
+        Dim resDBF = tmpPath_withoutExtension & ".dbf"
         If IO.File.Exists(SRCdbf) Then
             Try
                 IO.File.Copy(SRCdbf, resDBF)
@@ -79,8 +79,8 @@ Class ProcessShape
             End Try
         End If
         'copy cpg file if exists
-        Dim SRCcpg = IO.Path.ChangeExtension(tmpPathWithoutExtension, "cpg")
-        Dim rescpg = IO.Path.ChangeExtension(tmpPath_withoutExtension, "cpg")
+        Dim SRCcpg = tmpPathWithoutExtension & ".cpg"
+        Dim rescpg = tmpPath_withoutExtension & ".cpg"
         If IO.File.Exists(SRCcpg) Then
             Try
                 IO.File.Copy(SRCcpg, rescpg)
@@ -89,16 +89,27 @@ Class ProcessShape
                 Return False
             End Try
         End If
+        ' The source set is first saved in tmpPath\Src, and is put back when one of the two steps
+        ' below fails.
+        Dim srcCopy_withoutExtension = tmpPath & "\Src\" & IO.Path.GetFileName(tmpPathWithoutExtension)
+        IO.Directory.CreateDirectory(tmpPath & "\Src")
+        If Not clearPath(srcCopy_withoutExtension) OrElse Not copyPath(tmpPathWithoutExtension, srcCopy_withoutExtension) Then
+            ErrTxt = "не удалось сохранить в TMP исходные файлы"
+            Return False
+        End If
         ' The source files must be deleted before the results are copied in, because copyPath does
         ' not overwrite.
         If Not clearPath(tmpPathWithoutExtension) Then
             ErrTxt = "не удалось очистить папку исходных файлов"
+            clearPath(tmpPathWithoutExtension) : copyPath(srcCopy_withoutExtension, tmpPathWithoutExtension)
             Return False
         End If
         If Not copyPath(tmpPath_withoutExtension, tmpPathWithoutExtension) Then
             ErrTxt = "не удалось скопировать результат в папку исходных файлов"
+            clearPath(tmpPathWithoutExtension) : copyPath(srcCopy_withoutExtension, tmpPathWithoutExtension)
             Return False
         End If
+        clearPath(srcCopy_withoutExtension)
         ' The temp files are removed only after the copy into the source folder has succeeded.
         If Not clearPath(tmpPath_withoutExtension) Then
             ErrTxt = "не удалось очистить папку для формирования временных файлов"
@@ -112,10 +123,9 @@ Class ProcessShape
     ''' </summary>
     Public Shared Function createPRJ(ByVal prjPath As String, ByVal prjTxt As String) As Boolean
         Try
-            Dim sw As System.IO.TextWriter
-            sw = New System.IO.StreamWriter(prjPath, False, System.Text.Encoding.GetEncoding("windows-1251"))
-            sw.Write(prjTxt)
-            sw.Close()
+            Using sw As System.IO.TextWriter = New System.IO.StreamWriter(prjPath, False, System.Text.Encoding.GetEncoding("windows-1251"))
+                sw.Write(prjTxt)
+            End Using
         Catch ex As Exception
             Return False
         End Try
@@ -135,11 +145,13 @@ Class ProcessShape
     ''' </summary>
     Public Shared Function copyPath(ByVal FROM_Path As String, ByVal TO_Path As String) As Boolean
         Dim MyFolder = IO.Path.GetDirectoryName(FROM_Path)
-        ' The pattern roads.* also matches names such as roads.x.shp.
-        Dim Name = IO.Path.GetFileNameWithoutExtension(FROM_Path) & ".*"
+        ' The pattern roads.* also matches names such as roads.x.shp, which belong to another set
+        ' and are passed over.
+        Dim Name = IO.Path.GetFileName(FROM_Path) & ".*"
         Dim MyFilesFROM = IO.Directory.GetFiles(MyFolder, Name)
         Try
             For Each myFileFROM In MyFilesFROM
+                If IO.Path.GetFileNameWithoutExtension(myFileFROM).ToUpper <> IO.Path.GetFileName(FROM_Path).ToUpper Then Continue For
                 Dim myFileTO = IO.Path.GetDirectoryName(TO_Path) & "\" & IO.Path.GetFileName(myFileFROM)
                 IO.File.Copy(myFileFROM, myFileTO)
             Next
@@ -156,11 +168,12 @@ Class ProcessShape
     ''' </summary>
     Public Shared Function clearPath(ByVal mySRC_Path As String) As Boolean
         Dim MyDirectory = IO.Path.GetDirectoryName(mySRC_Path)
-        Dim Name = IO.Path.GetFileNameWithoutExtension(mySRC_Path) & ".*"
+        Dim Name = IO.Path.GetFileName(mySRC_Path) & ".*"
         ' GetFiles is outside the Try, so a missing folder throws instead of returning False.
         Dim MyFiles = IO.Directory.GetFiles(MyDirectory, Name)
         Try
             For Each MyFile In MyFiles
+                If IO.Path.GetFileNameWithoutExtension(MyFile).ToUpper <> IO.Path.GetFileName(mySRC_Path).ToUpper Then Continue For
                 IO.File.Delete(MyFile)
             Next
         Catch ex As Exception

@@ -70,13 +70,13 @@ Friend Class ShapeReadWriteClass
         Dim SrcPrjDef As String
 
         'проверим наличие файла
-        S = System.IO.Path.ChangeExtension(Me.SRC_shpPath, "shp")
+        S = Me.SRC_shpPath & ".shp"
         If Not System.IO.File.Exists(S) Then
             ErrTxt = "исходный Shape-файл не найден"
             Return False
         End If
 
-        S = System.IO.Path.ChangeExtension(Me.SRC_shpPath, "prj")
+        S = Me.SRC_shpPath & ".prj"
         If Not System.IO.File.Exists(S) Then
             ErrTxt = "не найден файл проекции"
             Return False
@@ -182,7 +182,7 @@ Friend Class ShapeReadWriteClass
         End Select
 
 
-        SRC_hShp = SHPOpen(Me.SRC_shpPath, "rb")
+        SRC_hShp = SHPOpen(Me.SRC_shpPath & ".shp", "rb")
         If SRC_hShp.ToInt64 = 0 Then
             ErrTxt = "не открыт исходный Shape-файл"
             Return False
@@ -194,7 +194,7 @@ Friend Class ShapeReadWriteClass
         SRC_maxX = MaxPoint(0) : SRC_maxY = MaxPoint(1)
 
         ' The result uses the source shape type, so each record can be copied as is.
-        RES_hShp = SHPCreate(Me.RES_shpPath, shpType)
+        RES_hShp = SHPCreate(Me.RES_shpPath & ".shp", shpType)
         If RES_hShp.Equals(System.IntPtr.Zero) Then
             ErrTxt = "не открыт результирующий Shape-файл"
             Return False
@@ -223,6 +223,7 @@ Friend Class ShapeReadWriteClass
     ''' </summary>
     Public Function ReadWrite_RingsShp(ByVal jRow As Integer) As Boolean
 
+        ErrTxt = ""
         Dim newRec As IntPtr
         Dim ApartP() As Integer
         Dim ApartT() As PartType
@@ -289,7 +290,7 @@ Friend Class ShapeReadWriteClass
                         If AvertexX(vVertex) < -5 Then AvertexX(vVertex) += 360
                     Next
                 End If
-            Else
+            ElseIf TransType = TRANS_TYPE.MyTransform Then
                 For vVertex = 0 To kVertex - 1
 
                     ' Longitudes above 180 are brought into -180..180 before conversion (e.g. 190

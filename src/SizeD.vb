@@ -211,10 +211,10 @@ Class rRectangleD
     Public Function RelationByY(ByVal R2 As rRectangleD) As yRel
         ' A missing rectangle is reported as Below; RelationByX reports it as Right.
         If R2 Is Nothing Then Return yRel.Below
-        If Me.yTop <= R2.yTop Then 'upper or intersect
-            If Me.yBottom > R2.yTop Then Return yRel.Intersect Else Return yRel.Above
+        If Me.yTop >= R2.yTop Then 'upper or intersect
+            If Me.yBottom < R2.yTop Then Return yRel.Intersect Else Return yRel.Above
         Else 'intersect or below
-            If Me.yTop >= R2.yBottom Then Return yRel.Below Else Return yRel.Intersect
+            If Me.yTop <= R2.yBottom Then Return yRel.Below Else Return yRel.Intersect
         End If
     End Function
     Public Function RelationByX(ByVal R2 As rRectangleD) As xRel

@@ -43,6 +43,7 @@ Friend Class WKTsrsClass
     Public Sub Init_From_WKT(ByVal WKT As String, Optional _OnlyNotProjected As Boolean = False)
 
         Ext_Value = Trim(WKT) : OnlyNotProjected = _OnlyNotProjected : Ext_Type = ExtCoordType.WKT
+        ErrTxt = "" : Dispose()
 
         If Ext_Value = "" Then
             ErrTxt = "Пустое описание проекции"
@@ -125,6 +126,7 @@ Friend Class WKTsrsClass
     Public Sub Init_From_EPSG(ByVal EPSGValue As String, Optional _OnlyNotProjected As Boolean = False)
 
         Ext_Value = Trim(EPSGValue) : OnlyNotProjected = _OnlyNotProjected : Ext_Type = ExtCoordType.EPSG
+        ErrTxt = "" : Dispose()
 
         If Ext_Value = "" Then
             ErrTxt = "Пустое описание проекции"
@@ -152,6 +154,7 @@ Friend Class WKTsrsClass
     Public Sub Init_From_Proj4(ByVal Proj4Value As String, Optional _OnlyNotProjected As Boolean = False)
 
         Ext_Value = Trim(Proj4Value) : OnlyNotProjected = _OnlyNotProjected : Ext_Type = ExtCoordType.Proj4
+        ErrTxt = "" : Dispose()
 
         If Ext_Value = "" Then
             ErrTxt = "Пустое описание проекции"

@@ -234,13 +234,14 @@ Class WordReport
         End If
 
         If FirstLineIndent Is Nothing Then FirstLineIndentVal = b.ParagraphFormat.FirstLineIndent Else FirstLineIndentVal = FirstLineIndent
-        If LeftIndent Is Nothing Then LeftIndentVal = b.ParagraphFormat.LeftIndent Else LeftIndentVal = LeftIndent
+        ' The builder's left indent already holds the hanging amount that SetStyle adds again.
+        If LeftIndent Is Nothing Then LeftIndentVal = b.ParagraphFormat.LeftIndent + Math.Min(b.ParagraphFormat.FirstLineIndent, 0) Else LeftIndentVal = LeftIndent
         If Font_Size Is Nothing OrElse Font_Size < 0 Then Font_SizeVal = b.Font.Size Else Font_SizeVal = Font_Size
         If Font_Bold Is Nothing Then Font_BoldVal = b.Font.Bold Else Font_BoldVal = Font_Bold
         If Font_Italic Is Nothing Then Font_ItalicVal = b.Font.Italic Else Font_ItalicVal = Font_Italic
         If StyleName Is Nothing OrElse StyleName = "" Then
-            ' Cases 0..3 are Heading1..Heading4 only while Heading1 is 1 and the next three follow
-            ' it. Any other identifier, Heading5 included, reads back as Normal.
+            ' Cases 0..4 are Heading1..Heading5 only while Heading1 is 1 and the next four follow
+            ' it. Any other identifier reads back as Normal.
             i = b.ParagraphFormat.StyleIdentifier - 1
             Select Case i
                 Case 0
@@ -251,6 +252,8 @@ Class WordReport
                     StyleNameVal = "Hdr3"
                 Case 3
                     StyleNameVal = "Hdr4"
+                Case 4
+                    StyleNameVal = "Hdr5"
                 Case Else
                     StyleNameVal = "Normal"
             End Select

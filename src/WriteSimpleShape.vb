@@ -36,11 +36,11 @@ Class WriteSimpleShape
         shpPath = _shpName
         shpType = _shpType
         Fields = _Fields
-        hShp = ShapeLib.SHPCreate(shpPath, shpType)
+        hShp = ShapeLib.SHPCreate(shpPath & ".shp", shpType)
 
         If hShp.Equals(IntPtr.Zero) Then Return False
-        hDbf = ShapeLib.DBFCreate(shpPath)
-        If hDbf.Equals(IntPtr.Zero) Then Return False
+        hDbf = ShapeLib.DBFCreate(shpPath & ".dbf")
+        If hDbf.Equals(IntPtr.Zero) Then ShapeLib.SHPClose(hShp) : Return False
         For i = 0 To Fields.Count - 1
             k_dbf = ShapeLib.DBFAddField(hDbf, Fields(i).FieldName, Fields(i).FieldType, Fields(i).FieldWidth, Fields(i).FieldDecimals)
         Next

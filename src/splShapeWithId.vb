@@ -22,18 +22,18 @@ Friend Class splShapeWithId
         Dim idNameAttr As Integer = -1
         Dim shpReader As New SimpleShapeFile(ShapePath, False, False, "")
 
-        If Not shpReader.Open(False) Then Return "Ошибка при открытии Shape-файла: " & Trim(shpReader.ErrTxt)
+        If Not shpReader.Open(False) Then shpReader.Close() : Return "Ошибка при открытии Shape-файла: " & Trim(shpReader.ErrTxt)
         ' The file must match shpType as given to the constructor. Nothing is read otherwise.
-        If shpReader.TypeShp <> shpType Then Return "Shape-файл не целевого типа"
+        If shpReader.TypeShp <> shpType Then shpReader.Close() : Return "Shape-файл не целевого типа"
         If IdName IsNot Nothing Then
             idNameAttr = shpReader.FindAttr(IdName)
             If idNameAttr >= 0 Then
                 ' Only integer fields are accepted, because id is an Integer.
                 If shpReader(idNameAttr) <> ShapeLib.DBFFieldType.FTInteger Then
-                    Return "недопустимый тип поля " & IdName
+                    shpReader.Close() : Return "недопустимый тип поля " & IdName
                 End If
             Else
-                Return "нет поля " & IdName
+                shpReader.Close() : Return "нет поля " & IdName
             End If
         End If
         MyProj = shpReader.PrjString
@@ -68,8 +68,9 @@ Friend Class splShapeWithId
         shpName = System.IO.Directory.GetParent(ShapePath).FullName & "/" & System.IO.Path.GetFileNameWithoutExtension(ShapePath)
 
         Dim attrList As New List(Of dbfFieldDef)
-        ' A single integer field, 5 characters wide, holds the id.
-        attrList.Add(New dbfFieldDef("idClass", ShapeLib.DBFFieldType.FTInteger, 5, 0))
+        ' A single integer field, 9 characters wide, holds the id; shapelib reads a wider one back
+        ' as a double, which ReadShape refuses.
+        attrList.Add(New dbfFieldDef("idClass", ShapeLib.DBFFieldType.FTInteger, 9, 0))
         Dim attrValues As New List(Of Object)
         attrValues.Add(id)
 

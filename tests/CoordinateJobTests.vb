@@ -50,6 +50,10 @@ Public Class CoordinateJobTests
         Assert.Equal(Status.None, res("a.shp"))
         Assert.False(IO.File.Exists(IO.Path.Combine(dir, "Старые", "a.prj")))
         Assert.Equal(Status.OnlySetDefaultCoord, res("b.shp"))
+
+        ' A rule file that cannot be opened leaves no list, so modes 1 and 2 refuse to start.
+        Assert.False(Invoke(frm, "ReadNotCoordDef", dir))
+        Assert.Null(Field(frm, "NotCoordFolders"))
         frm.Dispose()
     End Sub
 

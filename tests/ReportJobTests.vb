@@ -43,4 +43,15 @@ Public Class ReportJobTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ResetStyleKeepsAHangingIndent()
+        Dim WordDoc As New WordReport(IO.Path.Combine(NewFolder(), "r.doc"))
+        WordDoc.Open(Aspose.Words.PaperSize.A4, Aspose.Words.Orientation.Landscape)
+        WordDoc.SetStyle(Color.Blue, "Left", -10.0, 5.0)
+        WordDoc.ResetStyle()
+        WordDoc.ResetStyle()
+        Assert.Equal(15.0, WordDoc.b.ParagraphFormat.LeftIndent)
+        Assert.Equal(-10.0, WordDoc.b.ParagraphFormat.FirstLineIndent)
+    End Sub
+
 End Class

@@ -53,6 +53,31 @@ Public Class GeoWktTests
         Assert.Equal("EPSG:4284", New GeoWKT(GK7).Define_Geo_Proj4Def())
     End Sub
 
+    <Fact>
+    Public Sub PartlyReadProjectedSystemAnswersEmpty()
+        Dim noProjection As New GeoWKT(GK7.Replace("PROJECTION[""Gauss_Kruger""]", "PROJECTION[Gauss_Kruger]"))
+        Assert.True(noProjection.wktWithErrors)
+        Assert.Null(noProjection("central_meridian"))
+        Assert.Equal(-999.0, noProjection.ProjectionCentralMeridian)
+        Assert.Equal(0.0, noProjection.xy2m)
+        Dim noName As New GeoWKT(GK7.Replace("""Pulkovo_1942_GK_Zone_7""", "Zone_7"))
+        Assert.Equal(GeoWKT.PRJType.Projected, noName.wktType)
+        Assert.Equal("", noName.Define_Geo_Proj4Def())
+    End Sub
+
+    <Fact>
+    Public Sub NumbersAreReadWithADotUnderAnyCulture()
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Assert.Equal(DATUM.splDatumType.SK_42, New GeoWKT(SK42).DefineDatumSplType())
+            Assert.Equal(39.0, New GeoWKT(GK7).ProjectionCentralMeridian)
+            Assert.Equal(1.0, New GeoWKT(GK7).xy2m)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
 End Class
 
 Public Class RuleTests
@@ -70,6 +95,15 @@ Public Class RuleTests
         t.trans(lat, lon, 0)
         Near(37.6, 55.75, New PointD(t.lon, t.lat), 0.0000001)
         Assert.False(t.setTransformation(GSK2011Trasform.GEOGCS.SK_42, GSK2011Trasform.GEOGCS.WGS_84))
+    End Sub
+
+    <Fact>
+    Public Sub RelationByYTellsAboveBelowAndIntersect()
+        Dim low As New rRectangleD(0, 0, 10, 4), high As New rRectangleD(0, 5, 10, 5), mid As New rRectangleD(0, 3, 10, 4)
+        Assert.Equal(rRectangleD.yRel.Above, high.RelationByY(low))
+        Assert.Equal(rRectangleD.yRel.Below, low.RelationByY(high))
+        Assert.Equal(rRectangleD.yRel.Intersect, mid.RelationByY(high))
+        Assert.Equal(rRectangleD.yRel.Intersect, mid.RelationByY(low))
     End Sub
 
     <Fact>
@@ -107,7 +141,7 @@ Public Class RuleTests
     <Fact>
     Public Sub FileStepsTakeEveryFileOfTheBaseName()
         Dim src As String = NewFolder(), dst As String = NewFolder()
-        For Each name In {"a.shp", "a.dbf", "b.shp"}
+        For Each name In {"a.shp", "a.dbf", "b.shp", "a.v2.shp", "a.shp.xml"}
             IO.File.WriteAllText(IO.Path.Combine(src, name), name)
         Next
         Assert.Equal(src & "\a", ProcessShape.FilePath2FilePathWithoutExtension(IO.Path.Combine(src, "a.shp")))
@@ -115,7 +149,7 @@ Public Class RuleTests
         Assert.Equal({"a.dbf", "a.shp"}, IO.Directory.GetFiles(dst).Select(Function(f) IO.Path.GetFileName(f)).OrderBy(Function(f) f))
         Assert.False(ProcessShape.copyPath(src & "\a", dst & "\a"))
         Assert.True(ProcessShape.clearPath(src & "\a"))
-        Assert.Equal({"b.shp"}, IO.Directory.GetFiles(src).Select(Function(f) IO.Path.GetFileName(f)))
+        Assert.Equal({"a.shp.xml", "a.v2.shp", "b.shp"}, IO.Directory.GetFiles(src).Select(Function(f) IO.Path.GetFileName(f)).OrderBy(Function(f) f))
     End Sub
 
     <Fact>

@@ -45,6 +45,76 @@ Public Class TransformJobTests
     End Sub
 
     <Fact>
+    Public Sub DottedNamesAreSetsOfTheirOwn()
+        Dim frm As New Form1()
+        Dim dir As String = NewFolder()
+        WriteShape(IO.Path.Combine(dir, "a"), ShapeLib.ShapeType.Point, SK42, Pts(37.6, 55.75))
+        WriteShape(IO.Path.Combine(dir, "a.v2"), ShapeLib.ShapeType.Point, SK42, Pts(37.6, 55.75))
+        IO.File.WriteAllText(IO.Path.Combine(dir, "a.shp.xml"), "<metadata/>")
+
+        Dim res = RunPacket(frm, Form1.TransTypeCode.OnlyTrans, dir)
+
+        Assert.Equal(Status.OnlyTransform, res("a.shp"))
+        Assert.Equal(Status.OnlyTransform, res("a.v2.shp"))
+        Near(37.59812825, 55.75004362, ReadShape(IO.Path.Combine(dir, "a"))(0).P(0))
+        Near(37.59812825, 55.75004362, ReadShape(IO.Path.Combine(dir, "a.v2"))(0).P(0))
+        Assert.Equal(Field(frm, "TargetPRJ"), IO.File.ReadAllText(IO.Path.Combine(dir, "a.v2.prj")))
+        Assert.Equal("<metadata/>", IO.File.ReadAllText(IO.Path.Combine(dir, "a.shp.xml")))
+        Assert.Empty(IO.Directory.GetFiles(IO.Path.Combine(dir & "Tmp", "Src")))
+        frm.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' A file that cannot be deleted (chattr +i, as root) stops the swap; the source set is put back.
+    ''' </summary>
+    <Fact>
+    Public Sub SourceSetIsPutBackWhenTheSwapFails()
+        Dim frm As New Form1()
+        Dim dir As String = NewFolder()
+        WriteShape(IO.Path.Combine(dir, "a"), ShapeLib.ShapeType.Point, SK42, Pts(37.6, 55.75))
+        Dim before = IO.Directory.GetFiles(dir).ToDictionary(Function(f) f, Function(f) IO.File.ReadAllBytes(f))
+        ' The last file in listing order, so the files before it are deleted before the swap stops.
+        Dim locked As String = IO.Directory.GetFiles(dir).Last()
+        Diagnostics.Process.Start("chattr", "+i " & locked).WaitForExit()
+        Try
+            Assert.Equal(Status.ErrProcess, RunPacket(frm, Form1.TransTypeCode.OnlyTrans, dir)("a.shp"))
+        Finally
+            Diagnostics.Process.Start("chattr", "-i " & locked).WaitForExit()
+        End Try
+        Assert.Equal(before.Keys.OrderBy(Function(f) f), IO.Directory.GetFiles(dir).OrderBy(Function(f) f))
+        For Each f In before.Keys
+            Assert.Equal(before(f), IO.File.ReadAllBytes(f))
+        Next
+        frm.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' ShapeReadWriteClass as ProcessShape drives it, a row at a time.
+    ''' </summary>
+    <Fact>
+    Public Sub RowsAreWrittenOneByOne()
+        Dim frm As New Form1()
+        Dim dir As String = NewFolder()
+        WriteShape(IO.Path.Combine(dir, "gsk"), ShapeLib.ShapeType.Point, GSK, Pts(37.6, 55.75))
+        WriteShape(IO.Path.Combine(dir, "gk"), ShapeLib.ShapeType.Point, GK7, Pts(1.0E+30, 1.0E+30), Pts(7412088.836, 6181724.276))
+
+        Dim rw As New ShapeReadWriteClass()
+        Assert.True(rw.Open(IO.Path.Combine(dir, "gsk"), IO.Path.Combine(dir, "gskRes"), Field(frm, "TargetCoordRef")))
+        Assert.Equal(ShapeReadWriteClass.TRANS_TYPE.NoTransform, rw.TransType)
+        Assert.True(rw.ReadWrite_RingsShp(0))
+        rw.Close()
+        Near(37.6, 55.75, ReadShape(IO.Path.Combine(dir, "gskRes"))(0).P(0), 0)
+
+        Assert.True(rw.Open(IO.Path.Combine(dir, "gk"), IO.Path.Combine(dir, "gkRes"), Field(frm, "TargetCoordRef")))
+        Assert.False(rw.ReadWrite_RingsShp(0))
+        Assert.Equal("не прошло преобразование координат!", rw.ErrTxt)
+        Assert.True(rw.ReadWrite_RingsShp(1))
+        rw.Close()
+        Near(37.5981292, 55.75003744, ReadShape(IO.Path.Combine(dir, "gkRes")).Single().P(0))
+        frm.Dispose()
+    End Sub
+
+    <Fact>
     Public Sub Mode1GivesTheDefaultPrjThenTransforms()
         Dim frm As New Form1()
         Dim dir As String = NewFolder()

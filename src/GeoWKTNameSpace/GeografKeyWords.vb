@@ -60,6 +60,7 @@ Friend Class GeoWKT
         Get
             If wktType <> PRJType.Projected Then Return Nothing
             Dim TmpRes_PROJCS As PROJCS = CType(ResPar, PROJCS)
+            If TmpRes_PROJCS.Parameters Is Nothing Then Return Nothing
             For i As Integer = 0 To TmpRes_PROJCS.Parameters.Count - 1
                 If TmpRes_PROJCS.Parameters(i).Name.Name.ToUpper = ParName.ToUpper Then
                     Return TmpRes_PROJCS.Parameters(i)
@@ -75,9 +76,8 @@ Friend Class GeoWKT
             Dim Tmp_KSY_0 As PARAMETER = ProjectionParameter("central_meridian")
             ' -999 is the "not present" result, since a central meridian cannot take that value.
             If Tmp_KSY_0 Is Nothing Then Return -999
-            ' The implicit string-to-Double conversion parses with the current culture; swapping
-            ' the dot for a comma expects a culture whose decimal separator is a comma.
-            Dim lon_0 As Double = Tmp_KSY_0.Value.strValue.Replace(".", ",")
+            ' WKT numbers always use a decimal dot, so they are parsed with the invariant culture.
+            Dim lon_0 As Double = Double.Parse(Tmp_KSY_0.Value.strValue, Globalization.CultureInfo.InvariantCulture)
             Return lon_0
         End Get
     End Property
@@ -86,8 +86,9 @@ Friend Class GeoWKT
         Get
             If wktType <> PRJType.Projected Then Return 0
             Dim TmpRes_PROJCS As PROJCS = CType(ResPar, PROJCS)
+            If TmpRes_PROJCS.Linear_unit Is Nothing OrElse TmpRes_PROJCS.Linear_unit.ConversionFactor Is Nothing Then Return 0
             ' Same culture rule as the central meridian; for a metre-based unit the factor is 1.
-            Return TmpRes_PROJCS.Linear_unit.ConversionFactor.strValue.Replace(".", ",")
+            Return Double.Parse(TmpRes_PROJCS.Linear_unit.ConversionFactor.strValue, Globalization.CultureInfo.InvariantCulture)
         End Get
     End Property
 
@@ -136,6 +137,7 @@ Friend Class GeoWKT
     Function Define_Geo_Proj4Def() As String
         If wktType = PRJType.Projected Then
             Dim TmpRes_PROJCS As PROJCS = CType(ResPar, PROJCS)
+            If TmpRes_PROJCS.Geographic_cs Is Nothing Then Return ""
             Return TmpRes_PROJCS.Geographic_cs.DefineProj4Def()
         ElseIf wktType = PRJType.NotProjected Then
             Dim TmpRes_GEOGCS As GEOGCS = CType(ResPar, GEOGCS)
@@ -602,7 +604,7 @@ Friend Class AXIS
         Name = New NamePar(ctrl)
         If ctrl.ErrIndx >= 0 Then Return
         Dim nextRBr As Integer = ctrl.WKTString.IndexOf("]", ctrl.fIndx)
-        If nextRBr < 0 Then ctrl.ErrIndx = ctrl.fIndx : Return
+        If nextRBr <= ctrl.fIndx Then ctrl.ErrIndx = ctrl.fIndx : Return
         ' The one character after the closing quote is skipped as the comma. The trimmed text up
         ' to ']' must be one of the seven direction words.
         Spec = Trim(ctrl.WKTString.Substring(ctrl.fIndx + 1, nextRBr - ctrl.fIndx - 1))

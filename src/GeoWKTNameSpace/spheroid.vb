@@ -184,8 +184,8 @@ Friend Class SPHEROID
         Get
             Dim flattening, semiMajor As Double
             If Semi_major_axis Is Nothing OrElse Inverse_flattening Is Nothing Then Return SpheroidType.Unknown
-            semiMajor = CDbl(Semi_major_axis.strValue.Replace(".", ","))
-            flattening = CDbl(Inverse_flattening.strValue.Replace(".", ","))
+            semiMajor = Double.Parse(Semi_major_axis.strValue, Globalization.CultureInfo.InvariantCulture)
+            flattening = Double.Parse(Inverse_flattening.strValue, Globalization.CultureInfo.InvariantCulture)
             If semiMajor = 6378245 AndAlso flattening = 298.3 Then Return SpheroidType.Krasovsky_1940
             If semiMajor = 6378137 AndAlso flattening = 298.257223563 Then Return SpheroidType.WGS_1984
             If semiMajor = 6378136.5 AndAlso flattening = 298.2564151 Then Return SpheroidType.Russia_2011

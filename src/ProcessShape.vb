@@ -5,11 +5,11 @@ Class ProcessShape
 
     Public Function Process(ByVal shpPath As String, ByRef Wrt_TransType As ShapeReadWriteClass.TRANS_TYPE) As Boolean
         ErrTxt = ""
-        Dim tmpPathWithoutExtension = FilePath2FilePathWithoutExtension(shpPath)
-        Dim ShpFolder = IO.Path.GetDirectoryName(tmpPathWithoutExtension)
+        Dim sourcePathWithoutExtension = FilePath2FilePathWithoutExtension(shpPath)
+        Dim ShpFolder = IO.Path.GetDirectoryName(sourcePathWithoutExtension)
         ' Temp files keep the source base name, e.g. C:\data\a\roads.shp with tmpPath C:\tmp gives
         ' C:\tmp\roads.*.
-        Dim tmpPath_withoutExtension = tmpPath & "\" & IO.Path.GetFileName(tmpPathWithoutExtension)
+        Dim tmpPath_withoutExtension = tmpPath & "\" & IO.Path.GetFileName(sourcePathWithoutExtension)
 
         ' Leftovers with the same base name are removed first, because File.Copy below does not
         ' overwrite existing files.
@@ -17,7 +17,7 @@ Class ProcessShape
             ErrTxt = "не удалось очистить папку для формирования временных файлов"
             Return False
         End If
-        Dim sourcePRJ = tmpPathWithoutExtension & ".prj"
+        Dim sourcePRJ = sourcePathWithoutExtension & ".prj"
         If Not IO.File.Exists(sourcePRJ) Then
             If default_SourcePRJ <> "" Then
                 If Not createPRJ(sourcePRJ, default_SourcePRJ) Then
@@ -30,7 +30,7 @@ Class ProcessShape
             End If
         End If
         Dim SHP_read_write = New ShapeReadWriteClass()
-        If Not SHP_read_write.Open(tmpPathWithoutExtension, tmpPath_withoutExtension, TargetCoordRef) Then
+        If Not SHP_read_write.Open(sourcePathWithoutExtension, tmpPath_withoutExtension, TargetCoordRef) Then
             ErrTxt = SHP_read_write.ErrTxt
             SHP_read_write.Close()
             clearPath(tmpPath_withoutExtension)
@@ -68,7 +68,7 @@ Class ProcessShape
             Return False
         End If
         'copy dbf file if exists
-        Dim SRCdbf = tmpPathWithoutExtension & ".dbf"
+        Dim SRCdbf = sourcePathWithoutExtension & ".dbf"
         Dim resDBF = tmpPath_withoutExtension & ".dbf"
         If IO.File.Exists(SRCdbf) Then
             Try
@@ -79,7 +79,7 @@ Class ProcessShape
             End Try
         End If
         'copy cpg file if exists
-        Dim SRCcpg = tmpPathWithoutExtension & ".cpg"
+        Dim SRCcpg = sourcePathWithoutExtension & ".cpg"
         Dim rescpg = tmpPath_withoutExtension & ".cpg"
         If IO.File.Exists(SRCcpg) Then
             Try
@@ -91,22 +91,22 @@ Class ProcessShape
         End If
         ' The source set is first saved in tmpPath\Src, and is put back when one of the two steps
         ' below fails.
-        Dim srcCopy_withoutExtension = tmpPath & "\Src\" & IO.Path.GetFileName(tmpPathWithoutExtension)
+        Dim srcCopy_withoutExtension = tmpPath & "\Src\" & IO.Path.GetFileName(sourcePathWithoutExtension)
         IO.Directory.CreateDirectory(tmpPath & "\Src")
-        If Not clearPath(srcCopy_withoutExtension) OrElse Not copyPath(tmpPathWithoutExtension, srcCopy_withoutExtension) Then
+        If Not clearPath(srcCopy_withoutExtension) OrElse Not copyPath(sourcePathWithoutExtension, srcCopy_withoutExtension) Then
             ErrTxt = "не удалось сохранить в TMP исходные файлы"
             Return False
         End If
         ' The source files must be deleted before the results are copied in, because copyPath does
         ' not overwrite.
-        If Not clearPath(tmpPathWithoutExtension) Then
+        If Not clearPath(sourcePathWithoutExtension) Then
             ErrTxt = "не удалось очистить папку исходных файлов"
-            clearPath(tmpPathWithoutExtension) : copyPath(srcCopy_withoutExtension, tmpPathWithoutExtension)
+            clearPath(sourcePathWithoutExtension) : copyPath(srcCopy_withoutExtension, sourcePathWithoutExtension)
             Return False
         End If
-        If Not copyPath(tmpPath_withoutExtension, tmpPathWithoutExtension) Then
+        If Not copyPath(tmpPath_withoutExtension, sourcePathWithoutExtension) Then
             ErrTxt = "не удалось скопировать результат в папку исходных файлов"
-            clearPath(tmpPathWithoutExtension) : copyPath(srcCopy_withoutExtension, tmpPathWithoutExtension)
+            clearPath(sourcePathWithoutExtension) : copyPath(srcCopy_withoutExtension, sourcePathWithoutExtension)
             Return False
         End If
         clearPath(srcCopy_withoutExtension)

@@ -73,11 +73,11 @@ Friend Class GeoWKT
 
     Public ReadOnly Property ProjectionCentralMeridian As Double
         Get
-            Dim Tmp_KSY_0 As PARAMETER = ProjectionParameter("central_meridian")
+            Dim centralMeridian As PARAMETER = ProjectionParameter("central_meridian")
             ' -999 is the "not present" result, since a central meridian cannot take that value.
-            If Tmp_KSY_0 Is Nothing Then Return -999
+            If centralMeridian Is Nothing Then Return -999
             ' WKT numbers always use a decimal dot, so they are parsed with the invariant culture.
-            Dim lon_0 As Double = Double.Parse(Tmp_KSY_0.Value.strValue, Globalization.CultureInfo.InvariantCulture)
+            Dim lon_0 As Double = Double.Parse(centralMeridian.Value.strValue, Globalization.CultureInfo.InvariantCulture)
             Return lon_0
         End Get
     End Property
@@ -241,12 +241,12 @@ Friend Class NamePar
         ' Needs at least two characters left for the opening and closing quotes.
         If ctrl.fIndx > ctrl.WKTString.Length - 2 Then ctrl.ErrIndx = ctrl.fIndx : Return
         If ctrl.WKTString.Substring(ctrl.fIndx, 1) <> """" Then ctrl.ErrIndx = ctrl.fIndx : Return
-        Dim nextOCP As Integer = ctrl.WKTString.IndexOf("""", ctrl.fIndx + 1)
-        If nextOCP < 0 Then ctrl.ErrIndx = ctrl.fIndx : Return
+        Dim closingQuote As Integer = ctrl.WKTString.IndexOf("""", ctrl.fIndx + 1)
+        If closingQuote < 0 Then ctrl.ErrIndx = ctrl.fIndx : Return
         ' The name is the text up to the next quote, and the cursor ends just past that quote.
         ' Example: "\"Pulkovo\",..." gives Name = Pulkovo.
-        Name = ctrl.WKTString.Substring(ctrl.fIndx + 1, nextOCP - ctrl.fIndx - 1)
-        ctrl.fIndx = nextOCP + 1
+        Name = ctrl.WKTString.Substring(ctrl.fIndx + 1, closingQuote - ctrl.fIndx - 1)
+        ctrl.fIndx = closingQuote + 1
     End Sub
 
 End Class

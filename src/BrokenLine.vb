@@ -61,7 +61,6 @@ Friend Class BrokenLine
     ''' <returns>true, если ломаная пересекает прямоугольник </returns>
     Default Public ReadOnly Property CrossRectangle(ByVal TagRect As rRectangleD) As Boolean
         Get
-            Dim cross As Boolean = False
             Dim pCode As Byte
             ' The bounding box test skips the per-segment clipping when the line is far from the
             ' window.
@@ -75,7 +74,7 @@ Friend Class BrokenLine
                     If s.CSclip(TagRect, pCode) Then Return True
                 Next
             End If
-            Return cross
+            Return False
         End Get
     End Property
 

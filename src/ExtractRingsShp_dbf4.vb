@@ -44,8 +44,7 @@ Friend Class SimpleShapeFile
     Public ReadOnly Property isReady As Boolean
         Get
             ' True only when both the shp and the dbf handles are open.
-            Dim B As Integer = If((hDbf.ToInt64 = 0 OrElse hShp.ToInt64 = 0), 0, 1)
-            Return B
+            Return Not (hDbf.ToInt64 = 0 OrElse hShp.ToInt64 = 0)
         End Get
     End Property
     Private dbfPath As String

@@ -93,11 +93,9 @@ Public Class Form1
         ' Поиск файла пути сбора по умолчанию
 
         Dim CoordFolder As String
-        Dim isTrue As Boolean
 
         CoordFolder = Application.StartupPath & "\Coordinates"
-        isTrue = IO.Directory.Exists(CoordFolder)
-        If isTrue Then OpenFileDialog1.InitialDirectory = CoordFolder
+        If IO.Directory.Exists(CoordFolder) Then OpenFileDialog1.InitialDirectory = CoordFolder
         OpenFileDialog1.Title = "Найти файл NotDef"
         OpenFileDialog1.FileName = ""
         OpenFileDialog1.Filter = "Правило отбора данных для присвоения координат|*.NotDef"
@@ -108,8 +106,7 @@ Public Class Form1
 
             ' ReadNotCoordDef replaces NotCoordFolders. On failure it leaves Nothing, and modes 1
             ' and 2 then refuse to start.
-            isTrue = (Not ReadNotCoordDef(NotCoordDefTextBox.Text))
-            If isTrue Then
+            If Not ReadNotCoordDef(NotCoordDefTextBox.Text) Then
                 MsgBox("Не удалось прочитать правило отбора", MsgBoxStyle.Critical)
                 NotCoordDefTextBox.Text = ""
             End If
@@ -122,11 +119,9 @@ Public Class Form1
     Private Sub FindDefaultFileButton_Click(sender As Object, e As EventArgs) Handles FindDefaultFileButton.Click
         ' Поиск файла PRJ
         Dim CoordFolder As String
-        Dim isTrue As Boolean
 
         CoordFolder = Application.StartupPath & "\Coordinates"
-        isTrue = IO.Directory.Exists(CoordFolder)
-        If isTrue Then OpenFileDialog1.InitialDirectory = CoordFolder
+        If IO.Directory.Exists(CoordFolder) Then OpenFileDialog1.InitialDirectory = CoordFolder
         OpenFileDialog1.Title = "Найти файл PRJ"
         OpenFileDialog1.FileName = ""
         OpenFileDialog1.Filter = "Система координат по умолчанию|*.prj"
@@ -140,8 +135,7 @@ Public Class Form1
             myWKT.Init(DefaultCoordinatePathTextBox.Text, False)
             ' A non-empty ErrTxt is the failure signal. Only on success does Ext_Value become the
             ' default coordinate text.
-            isTrue = myWKT.ErrTxt <> ""
-            If isTrue Then
+            If myWKT.ErrTxt <> "" Then
                 MsgBox(myWKT.ErrTxt)
             Else
                 DefaultCoordinateTextBox.Text = myWKT.Ext_Value
@@ -247,12 +241,9 @@ Public Class Form1
         DefaultCoordinate = Trim(DefaultCoordinateTextBox.Text)
 
         ErrTxt = ""
-        Dim isTrue As Boolean
-        isTrue = (SrcPath = "")
-        If isTrue Then AddErr("Не задана папка исходных данных")
+        If SrcPath = "" Then AddErr("Не задана папка исходных данных")
 
-        isTrue = ((Not TransOnSite) And (ResPath = ""))
-        If isTrue Then AddErr("Не задана папка для записи результата")
+        If (Not TransOnSite) And (ResPath = "") Then AddErr("Не задана папка для записи результата")
 
 
         Select Case TransType
@@ -261,8 +252,7 @@ Public Class Form1
                 'ничего не проверяем
 
             Case TransTypeCode.TransAndDefault
-                isTrue = (TmpPath = "")
-                If isTrue Then AddErr("Не задана папка для записи временных файлов")
+                If TmpPath = "" Then AddErr("Не задана папка для записи временных файлов")
 
             Case TransTypeCode.OnlyDefault
                 'ничего не проверяем
@@ -273,17 +263,14 @@ Public Class Form1
 
             Case TransTypeCode.TransAndDefault, TransTypeCode.OnlyDefault
 
-                isTrue = (DefaultCoordinate = "")
-                If isTrue Then AddErr("Не задана исходная система координат по умолчанию")
+                If DefaultCoordinate = "" Then AddErr("Не задана исходная система координат по умолчанию")
                 ' Stays Nothing until a rule file is read. An empty rule file gives an empty list,
                 ' which passes this check.
-                isTrue = (NotCoordFolders Is Nothing)
-                If isTrue Then AddErr("Не задано правило отбора данных для присвоения исходной системы координат")
+                If NotCoordFolders Is Nothing Then AddErr("Не задано правило отбора данных для присвоения исходной системы координат")
 
         End Select
 
-        isTrue = (ErrTxt <> "")
-        If isTrue Then
+        If ErrTxt <> "" Then
             MsgBox(ErrTxt, MsgBoxStyle.Exclamation)
             Exit Sub
         End If
@@ -296,13 +283,11 @@ Public Class Form1
             ResCatalogPath = Trim(SrcPath)
         Else
             Dim ResFolder As New IO.DirectoryInfo(SrcPath)
-            Dim ResCatalogName As String = ResFolder.Name
             ' The result folder is ResPath plus the source folder's name, e.g. source
             ' C:\Maps\Sheet1 and ResPath D:\Out give D:\Out\Sheet1. An existing folder of that
             ' name stops the run, so earlier results are never merged into.
             ResCatalogPath = IO.Path.Combine(ResPath, ResFolder.Name)
-            isTrue = (IO.Directory.Exists(ResCatalogPath))
-            If isTrue Then
+            If IO.Directory.Exists(ResCatalogPath) Then
                 MsgBox("В папке для записи результата уже есть одноименные данные", MsgBoxStyle.Exclamation)
                 Exit Sub
             End If
@@ -336,8 +321,7 @@ Public Class Form1
 
         ' With nothing to process, the run ends without a report. In copy mode the copied folder
         ' is left in place.
-        isTrue = (myProcess.nFiles = 0)
-        If isTrue Then
+        If myProcess.nFiles = 0 Then
             myProcess = Nothing
             GC.Collect()
             Call ResetMainWindow()
@@ -549,12 +533,7 @@ Public Class Form1
             Dim Fname As String
             Fname = FilePath.ToUpper
             Fname = Fname.Substring(mainPath.Length)
-            Dim c As Integer = Fname.IndexOf(BaseName.ToUpper)
-            If c >= 0 Then
-                Return True
-            Else
-                Return False
-            End If
+            Return Fname.IndexOf(BaseName.ToUpper) >= 0
 
         End Function
 
@@ -612,9 +591,7 @@ Public Class Form1
         Dim pCent As Integer = 0
 
 
-        Dim Vnmz_d As Double = PartNmb
-        Dim sum_d As Double = SumNmb
-        If SumNmb > 0 Then pCent = CInt(Math.Round(Vnmz_d / sum_d * 100))
+        If SumNmb > 0 Then pCent = CInt(Math.Round(PartNmb / SumNmb * 100))
 
         Percent = pCent
 

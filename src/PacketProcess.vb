@@ -31,8 +31,6 @@ Friend Class PacketProcess
         Me.default_SourcePRJ = default_SourcePRJ
         Me.NotCoordFolders = NotCoordFolders
         Me.tmpPath = Trim(tmpPath)
-        TargetCoord_Value = Trim(TargetCoord_Value)
-        TargetCoord_Type = TargetCoord_Type
         TargetPRJ = Trim(TargetPrj)
         ' ProcessShape is built only when coordinates may be transformed. In OnlyDefault mode wrt
         ' stays Nothing, and Process returns before it is used.
@@ -140,8 +138,6 @@ Friend Class PacketProcess
     Private tmpPath As String
     Private default_SourcePRJ As String
     Private NotCoordFolders As List(Of Form1.NotCoordFolderClass)
-    Private TargetCoord_Value As String
-    Private TargetCoord_Type As WKTsrsClass.ExtCoordType
     Private TargetPRJ As String
     Private wrt As ProcessShape
     Private SourcePathList As String()

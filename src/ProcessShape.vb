@@ -6,7 +6,6 @@ Class ProcessShape
     Public Function Process(ByVal shpPath As String, ByRef Wrt_TransType As ShapeReadWriteClass.TRANS_TYPE) As Boolean
         ErrTxt = ""
         Dim sourcePathWithoutExtension = FilePath2FilePathWithoutExtension(shpPath)
-        Dim ShpFolder = IO.Path.GetDirectoryName(sourcePathWithoutExtension)
         ' Temp files keep the source base name, e.g. C:\data\a\roads.shp with tmpPath C:\tmp gives
         ' C:\tmp\roads.*.
         Dim tmpPath_withoutExtension = tmpPath & "\" & IO.Path.GetFileName(sourcePathWithoutExtension)

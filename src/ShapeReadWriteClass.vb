@@ -227,7 +227,7 @@ Friend Class ShapeReadWriteClass
         Dim newRec As IntPtr
         Dim ApartP() As Integer
         Dim ApartT() As PartType
-        Dim kPart, vPart As Integer
+        Dim kPart As Integer
         Dim AvertexX(), AvertexY() As Double
         Dim vVertex As Integer
         Dim kVertex As Integer
@@ -316,7 +316,7 @@ Friend Class ShapeReadWriteClass
         'запись объекта
         newRec = SHPCreateObject(shpType, jRow, kPart, ApartP, ApartT, kVertex, AvertexX, AvertexY, Nothing, Nothing)
         ' Index -1 appends a new record.
-        vPart = SHPWriteObject(RES_hShp, -1, newRec)
+        SHPWriteObject(RES_hShp, -1, newRec)
         SHPDestroyObject(newRec)
 
 

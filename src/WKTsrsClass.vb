@@ -98,13 +98,12 @@ Friend Class WKTsrsClass
             'определяем EPSG проекции
             Try
                 CoordSystem = New OSGeo.OSR.SpatialReference("")
-                Dim err As Integer
                 ' Definitions starting with "+" are Proj4. Anything else is taken as
                 ' "EPSG:<code>".
                 If SrcPrjDef.Substring(0, 1) = "+" Then
-                    err = CoordSystem.ImportFromProj4(SrcPrjDef)
+                    CoordSystem.ImportFromProj4(SrcPrjDef)
                 Else
-                    err = CoordSystem.ImportFromEPSG(getIntEPSG(SrcPrjDef))
+                    CoordSystem.ImportFromEPSG(getIntEPSG(SrcPrjDef))
                 End If
 
                 If Not testConvert2Proj4() Then
@@ -135,8 +134,7 @@ Friend Class WKTsrsClass
 
         Try
             CoordSystem = New OSGeo.OSR.SpatialReference("")
-            Dim err As Integer
-            err = CoordSystem.ImportFromEPSG(getIntEPSG(Ext_Value))
+            CoordSystem.ImportFromEPSG(getIntEPSG(Ext_Value))
 
             If Not testConvert2Proj4() Then
                 Return
@@ -163,8 +161,7 @@ Friend Class WKTsrsClass
 
         Try
             CoordSystem = New OSGeo.OSR.SpatialReference("")
-            Dim err As Integer
-            err = CoordSystem.ImportFromProj4(Trim(Proj4Value))
+            CoordSystem.ImportFromProj4(Trim(Proj4Value))
 
             If Not testConvert2Proj4() Then
                 Return

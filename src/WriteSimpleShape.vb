@@ -30,7 +30,7 @@ Class WriteSimpleShape
     Public Function CreateShape(_shpName As String, _shpType As ShapeLib.ShapeType, ByVal _Fields As List(Of dbfFieldDef),
                                 Optional MyProj As String = Nothing) As Boolean
         ' Проверка
-        Dim i, k_dbf As Integer
+        Dim i As Integer
         Dim wr As IO.TextWriter
 
         shpPath = _shpName
@@ -42,7 +42,7 @@ Class WriteSimpleShape
         hDbf = ShapeLib.DBFCreate(shpPath & ".dbf")
         If hDbf.Equals(IntPtr.Zero) Then ShapeLib.SHPClose(hShp) : Return False
         For i = 0 To Fields.Count - 1
-            k_dbf = ShapeLib.DBFAddField(hDbf, Fields(i).FieldName, Fields(i).FieldType, Fields(i).FieldWidth, Fields(i).FieldDecimals)
+            ShapeLib.DBFAddField(hDbf, Fields(i).FieldName, Fields(i).FieldType, Fields(i).FieldWidth, Fields(i).FieldDecimals)
         Next
 
         ' The .prj file is written only for a non-blank projection. It is overwritten, not
@@ -57,7 +57,6 @@ Class WriteSimpleShape
         Return True
     End Function
     Public Sub WriteRec(ByVal Geometry As List(Of PointD), ByVal Attrs As List(Of Object))
-        Dim k_dbf As Integer
         Dim cRecord As Integer = Geometry.Count
         Dim hObj As IntPtr
         ' VB array bounds are upper indices, so each array holds cRecord+1 elements. Only the
@@ -70,7 +69,7 @@ Class WriteSimpleShape
         Next
         hObj = ShapeLib.SHPCreateSimpleObject(shpType, cRecord, x, y, z)
         ' Index -1 tells shapelib to append a new shape rather than overwrite an existing one.
-        k_dbf = ShapeLib.SHPWriteObject(hShp, -1, hObj)
+        ShapeLib.SHPWriteObject(hShp, -1, hObj)
         ShapeLib.SHPDestroyObject(hObj)
         ' Attrs is matched to Fields by position and needs at least Fields.Count entries. A value
         ' that cannot be converted to its field type throws. Fields of any other type get no
@@ -78,15 +77,15 @@ Class WriteSimpleShape
         For i = 0 To Fields.Count - 1
             Select Case Fields(i).FieldType
                 Case ShapeLib.DBFFieldType.FTInteger
-                    k_dbf = ShapeLib.DBFWriteIntegerAttribute(hDbf, iShape, i, CInt(Attrs(i)))
+                    ShapeLib.DBFWriteIntegerAttribute(hDbf, iShape, i, CInt(Attrs(i)))
                 Case ShapeLib.DBFFieldType.FTDouble
-                    k_dbf = ShapeLib.DBFWriteDoubleAttribute(hDbf, iShape, i, CDbl(Attrs(i)))
+                    ShapeLib.DBFWriteDoubleAttribute(hDbf, iShape, i, CDbl(Attrs(i)))
                 Case ShapeLib.DBFFieldType.FTLogical
-                    k_dbf = ShapeLib.DBFWriteLogicalAttribute(hDbf, iShape, i, CBool(Attrs(i)))
+                    ShapeLib.DBFWriteLogicalAttribute(hDbf, iShape, i, CBool(Attrs(i)))
                 Case ShapeLib.DBFFieldType.FTString
-                    k_dbf = ShapeLib.DBFWriteStringAttribute(hDbf, iShape, i, CStr(Attrs(i)))
+                    ShapeLib.DBFWriteStringAttribute(hDbf, iShape, i, CStr(Attrs(i)))
                 Case ShapeLib.DBFFieldType.FTDate
-                    k_dbf = ShapeLib.DBFWriteDateAttribute(hDbf, iShape, i, CDate(Attrs(i)))
+                    ShapeLib.DBFWriteDateAttribute(hDbf, iShape, i, CDate(Attrs(i)))
             End Select
         Next
         ' iShape is the table row for the next record. It stays equal to the shape index only

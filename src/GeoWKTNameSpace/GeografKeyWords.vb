@@ -77,8 +77,7 @@ Friend Class GeoWKT
             ' -999 is the "not present" result, since a central meridian cannot take that value.
             If centralMeridian Is Nothing Then Return -999
             ' WKT numbers always use a decimal dot, so they are parsed with the invariant culture.
-            Dim lon_0 As Double = Double.Parse(centralMeridian.Value.strValue, Globalization.CultureInfo.InvariantCulture)
-            Return lon_0
+            Return Double.Parse(centralMeridian.Value.strValue, Globalization.CultureInfo.InvariantCulture)
         End Get
     End Property
 

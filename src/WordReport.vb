@@ -210,14 +210,12 @@ Class WordReport
         Dim Font_ItalicVal As Boolean
         Dim StyleNameVal As String
         Dim Font_NameVal As String
-        Dim i As Integer
 
         If Clr IsNot Nothing Then clrVal = Clr Else clrVal = b.Font.Color
         If Alignment Is Nothing OrElse Alignment = "" Then
             ' Distributed reads back as Justify. An alignment not listed leaves txtAlignment
             ' empty, and SetStyle turns that into Left.
-            i = b.ParagraphFormat.Alignment
-            Select Case i
+            Select Case b.ParagraphFormat.Alignment
                 Case ParagraphAlignment.Left
                     txtAlignment = "Left"
                 Case ParagraphAlignment.Center
@@ -240,19 +238,17 @@ Class WordReport
         If Font_Bold Is Nothing Then Font_BoldVal = b.Font.Bold Else Font_BoldVal = Font_Bold
         If Font_Italic Is Nothing Then Font_ItalicVal = b.Font.Italic Else Font_ItalicVal = Font_Italic
         If StyleName Is Nothing OrElse StyleName = "" Then
-            ' Cases 0..4 are Heading1..Heading5 only while Heading1 is 1 and the next four follow
-            ' it. Any other identifier reads back as Normal.
-            i = b.ParagraphFormat.StyleIdentifier - 1
-            Select Case i
-                Case 0
+            ' Any identifier other than Heading1..Heading5 reads back as Normal.
+            Select Case b.ParagraphFormat.StyleIdentifier
+                Case StyleIdentifier.Heading1
                     StyleNameVal = "Hdr1"
-                Case 1
+                Case StyleIdentifier.Heading2
                     StyleNameVal = "Hdr2"
-                Case 2
+                Case StyleIdentifier.Heading3
                     StyleNameVal = "Hdr3"
-                Case 3
+                Case StyleIdentifier.Heading4
                     StyleNameVal = "Hdr4"
-                Case 4
+                Case StyleIdentifier.Heading5
                     StyleNameVal = "Hdr5"
                 Case Else
                     StyleNameVal = "Normal"
